@@ -2,6 +2,7 @@ Imports System.Data.SqlClient
 Imports System.Globalization
 Imports System.Text.RegularExpressions
 
+Namespace BusinessLayer
 ''' <summary>
 ''' Data access layer class which fully encapsulates one connection or
 ''' transaction.  Instantiate a new DataAccessLayer object to use data
@@ -790,3 +791,4 @@ Public NotInheritable Class SqlDataAccessLayer
     End Sub
 #End Region
 End Class
+End Namespace

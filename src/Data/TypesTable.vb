@@ -182,7 +182,7 @@ Namespace Data
 			End Set
 		End Property
 
-		Public Property SortOrder() As Integer
+		Public Property SortOrder() As Integer Implements ISortable.SortOrder
 			Get
 				Return _sortOrder
 			End Get
