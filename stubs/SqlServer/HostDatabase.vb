@@ -6,7 +6,6 @@ Public Class HostDatabase
 
     Private ReadOnly _path As String
     Private _data As DataSet
-    Private _lastWrite As DateTime
 
     Public Sub New(ByVal path As String)
         _path = path
@@ -19,8 +18,9 @@ Public Class HostDatabase
     ''' </summary>
     Public Function Execute(ByVal name As String, ByVal parameters As Dictionary(Of String, Object), ByVal inTransaction As Boolean) As Object
         SyncLock Me
-            ' The file may have been changed by hand since it was read.
-            If Not _data.HasChanges() AndAlso File.GetLastWriteTimeUtc(_path) <> _lastWrite Then Load()
+            ' Read again, since the file may have been changed by hand, unless a transaction has
+            ' changes pending.
+            If Not _data.HasChanges() Then Load()
             Dim result As Object = Run(name, parameters)
             If Not inTransaction AndAlso _data.HasChanges() Then Save()
             Return result
@@ -44,13 +44,12 @@ Public Class HostDatabase
     Private Sub Load()
         _data = New DataSet()
         _data.ReadXml(_path, XmlReadMode.ReadSchema)
-        _lastWrite = File.GetLastWriteTimeUtc(_path)
+        _data.AcceptChanges()
     End Sub
 
     Private Sub Save()
         _data.AcceptChanges()
         _data.WriteXml(_path, XmlWriteMode.WriteSchema)
-        _lastWrite = File.GetLastWriteTimeUtc(_path)
     End Sub
 
 #Region "Procedures"
