@@ -27,6 +27,7 @@ Public Class LockAndHelpTests
         Dim splashes As Integer = -1
         Dim checks As Integer
         Dim lockedAt As Point
+        Dim covered As Boolean
         run.Run(Sub(form)
                     Dim home As Point = form.Location
                     run.WhileWaiting = Sub()
@@ -37,6 +38,7 @@ Public Class LockAndHelpTests
                                            If checks < 3 Then Return
                                            splashes = open
                                            lockedAt = form.Location
+                                           covered = Application.OpenForms.OfType(Of LockSplash)().Single().Bounds.Contains(form.Bounds)
                                            Post(form, SharedModule.WIN32_MESSAGES.WM_UNLOCKED)
                                        End Sub
                     Post(form, SharedModule.WIN32_MESSAGES.WM_REPOSITION)
@@ -45,6 +47,7 @@ Public Class LockAndHelpTests
                     Application.DoEvents()
                     Assert.Equal(1, splashes)
                     Assert.Equal(Screen.FromControl(form).WorkingArea.Location, lockedAt)
+                    Assert.True(covered, "The splash does not cover the form.")
                     Assert.Equal(home, form.Location)
                     Assert.Empty(Application.OpenForms.OfType(Of LockSplash)())
                 End Sub)
