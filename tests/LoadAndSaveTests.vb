@@ -33,6 +33,8 @@ Public Class LoadAndSaveTests
                     Assert.StartsWith("Enter the figures for the month", form.Tbx_Instructions.Text)
                     Assert.Equal("Last Modified: " & #11/30/2026#.ToShortDateString(), form.LblLastUpdate.Text)
                     Assert.Equal({"Full-Time Staff=7.50", "Classrooms=0.00", "Enrolled Students=42.00", "Monthly Tuition Revenue=0.00"}, Rows(form))
+                    Assert.Equal({"Staff working 30 hours a week or more", "Staff working 30 hours a week or more"},
+                                 {form.DGView.Rows(0).Cells("ColDisplay").ToolTipText, form.DGView.Rows(0).Cells("ColDecValue").ToolTipText})
                     ' Two requested values are not stored yet.
                     Assert.True(form.BtnSave.Enabled)
                 End Sub)

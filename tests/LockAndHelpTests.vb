@@ -5,16 +5,16 @@ Imports Zalnevel
 
 Public Class LockAndHelpTests
 
-    Private Const WM_KEYDOWN As Integer = &H100
+    Friend Const WM_KEYDOWN As Integer = &H100
 
     Public Sub New()
         HostData.Reset()
     End Sub
 
     ''' <summary>
-    ''' Posts a window message to a control, as the host does.
+    ''' Posts a window message to a control, as the host or the keyboard does.
     ''' </summary>
-    Private Shared Sub Post(ByVal target As Control, ByVal message As Integer, Optional ByVal wParam As Integer = 0)
+    Friend Shared Sub Post(ByVal target As Control, ByVal message As Integer, Optional ByVal wParam As Integer = 0)
         Dim windowsForms As Assembly = GetType(Control).Assembly
         Dim msg As Type = windowsForms.GetType("System.Windows.Forms.Msg")
         windowsForms.GetType("System.Windows.Forms.XplatUI").GetMethod("PostMessage", BindingFlags.Static Or BindingFlags.NonPublic, Nothing, {GetType(IntPtr), msg, GetType(IntPtr), GetType(IntPtr)}, Nothing) _
