@@ -7,8 +7,8 @@ Public Class ValueEntryTests
     End Sub
 
     ''' <summary>
-    ''' Presses and releases the key of each character, as the keyboard does; the message loop
-    ''' turns each key down into its character.
+    ''' Presses and releases the key of each character on the cell's text box, as the keyboard does
+    ''' once the cell has the focus; the message loop turns each key down into its character.
     ''' </summary>
     Private Shared Sub Type(ByVal editor As Control, ByVal text As String)
         For Each c As Char In text
