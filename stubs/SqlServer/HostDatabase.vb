@@ -126,9 +126,7 @@ Public Class HostDatabase
     Private Function Insert(ByVal table As DataTable, ByVal p As Dictionary(Of String, Object)) As DataTable
         Dim key As DataColumn = table.Columns(0)
         Dim row As DataRow = table.NewRow()
-        For Each entry As KeyValuePair(Of String, Object) In p
-            If table.Columns.Contains(entry.Key) Then row(entry.Key) = Normalize(entry.Value, table.Columns(entry.Key))
-        Next
+        SetColumns(row, p)
         row(key) = table.Rows.Cast(Of DataRow).Select(Function(r) CInt(r(key))).DefaultIfEmpty(0).Max() + 1
         table.Rows.Add(row)
         Return Query(table.TableName, Function(r) r Is row, key.ColumnName)
@@ -146,13 +144,20 @@ Public Class HostDatabase
                 If entry.Key.StartsWith("original", StringComparison.OrdinalIgnoreCase) AndAlso
                     Not Same(row, entry.Key.Substring("original".Length), entry.Value) Then Return 0
             Next
-            For Each entry As KeyValuePair(Of String, Object) In p
-                If table.Columns.Contains(entry.Key) Then row(entry.Key) = Normalize(entry.Value, table.Columns(entry.Key))
-            Next
+            SetColumns(row, p)
             Return 1
         Next
         Return 0
     End Function
+
+    ''' <summary>
+    ''' Sets each column of the row that a parameter names to the parameter's value.
+    ''' </summary>
+    Private Shared Sub SetColumns(ByVal row As DataRow, ByVal p As Dictionary(Of String, Object))
+        For Each entry As KeyValuePair(Of String, Object) In p
+            If row.Table.Columns.Contains(entry.Key) Then row(entry.Key) = Normalize(entry.Value, row.Table.Columns(entry.Key))
+        Next
+    End Sub
 
 #End Region
 
