@@ -537,6 +537,9 @@ Public NotInheritable Class SqlDataAccessLayer
 
             TraceResult(String.Format("RecordsAffected = {0}", value.RecordsAffected))
 
+            ' With CloseConnection the returned reader closes the connection, so Close below
+            ' leaves it open; it closes it only when no reader was returned.
+            If behavior = CommandBehavior.CloseConnection Then _connectionOpened = False
             Return value
         Catch ex As SqlException
             Throw TranslateException(ex)
@@ -623,7 +626,7 @@ Public NotInheritable Class SqlDataAccessLayer
                 _dbCommand.Dispose()
             End If
 
-            If _connectionOpened AndAlso Not _startNewTransaction AndAlso _dbConnection IsNot Nothing Then
+            If _connectionOpened AndAlso _startNewTransaction AndAlso _dbConnection IsNot Nothing Then
                 If _dbConnection.State <> ConnectionState.Closed Then
                     _dbConnection.Close()
                 End If

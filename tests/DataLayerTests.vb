@@ -28,6 +28,39 @@ Public Class DataLayerTests
     End Sub
 
     <Fact>
+    Public Sub AReaderThatClosesTheConnectionItselfCanBeRead()
+        Using dal As New SqlDataAccessLayer()
+            dal.CreateConnection(DatabaseHelper.GetConnectionString())
+            dal.Query = "G_Schools_Read"
+            dal.AddParameter("@SchoolID", 1)
+            Using reader As SqlClient.SqlDataReader = dal.ExecuteReader(CommandBehavior.CloseConnection)
+                Assert.True(reader.Read())
+                Assert.Equal("Maple Grove Learning Center", reader("SchoolName"))
+            End Using
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ATextRowWithoutTextSavesItsNewText()
+        HostData.Edit(Sub(data) HostData.StoredRow(data, 17)("TxtValue") = DBNull.Value)
+        Dim record As UserDefinedData = UserDefinedDataCollection.LoadByUserDefinedExTID(1, 2).Single(Function(item) item.UserDefinedFieldId = 17)
+        record.BeginEdit()
+        record.TxtValue = "Roof repaired"
+        record.EndEdit()
+        record.Save()
+        Assert.Equal("Roof repaired", CStr(HostData.StoredRow(HostData.Read(), 17)("TxtValue")))
+    End Sub
+
+    <Fact>
+    Public Sub AFieldsDescriptionChangeNamesTheDescriptionProperty()
+        Dim field As New UserDefinedField()
+        Dim changed As New List(Of String)
+        AddHandler field.PropertyChanged, Sub(sender, e) changed.Add(e.PropertyName)
+        field.Description = "Classrooms"
+        Assert.Equal({"Description"}, changed)
+    End Sub
+
+    <Fact>
     Public Sub SchoolHoursGiveTheOpenDaysAndTheFirstDayOfTheWeek()
         Dim start, startED As DayOfWeek
         Assert.Equal({False, True, True, True, True, True, False}, School.GetOpenClosedDays(1, start, startED))

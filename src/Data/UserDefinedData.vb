@@ -75,12 +75,8 @@ Namespace Data
 					ElseIf Value.Length > 255 Then
 						Value = Value.Substring(0, 255)
 					End If
-				Else
-					Value = String.Empty
 				End If
 
-				' String.Equals treats Nothing and an empty string as different, so switching
-				' between them raises a notification.
 				If Not String.Equals(Value, _txtValue) Then
 					_txtValue = Value
 					NotifyPropertyChanged("TxtValue")

@@ -95,7 +95,7 @@ Public NotInheritable Class UserDefinedField
 			If value Is Nothing Then value = ""
 			If Not value.Equals(_description) Then
 				_description = value
-				NotifyPropertyChanged("[Description]")
+				NotifyPropertyChanged("Description")
 			End If
 		End Set
 	End Property
