@@ -135,9 +135,6 @@ Public Class FrmDataLoader
                         _modifiedDateUDF.TargetId = _schoolID
                         ' The placeholder alone does not count as an unsaved change.
                         _hasNewUnsaveValue = False
-                        ' The loop stops at the ModifiedDate field, so an instructions field that
-                        ' comes after it is never read.
-                        Exit For
                     End If
                 Next
             Else
@@ -354,11 +351,14 @@ Public Class FrmDataLoader
 
     Public Sub SaveAll()
         Try
-            ' The date is stamped on every save, even when no value changed.
-            _modifiedDateUDF.BeginEdit()
-            _modifiedDateUDF.DatValue = Now
-            _modifiedDateUDF.EndEdit()
-            _modifiedDateUDF.Save()
+            ' The date is stamped on every save, even when no value changed, where the request
+            ' has a ModifiedDate field.
+            If _modifiedDateUDF IsNot Nothing Then
+                _modifiedDateUDF.BeginEdit()
+                _modifiedDateUDF.DatValue = Now
+                _modifiedDateUDF.EndEdit()
+                _modifiedDateUDF.Save()
+            End If
 
             For Each ud As UserDefinedData In UserDefinedDataBindingSource
                 ' Only new or changed records are written.
@@ -451,7 +451,7 @@ Public Class FrmDataLoader
                 isLocked = False
             End If
 
-            _formLoop.RestoreOpenFormPositions()
+            If _formLoop IsNot Nothing Then _formLoop.RestoreOpenFormPositions()
 
         Else
             MyBase.WndProc(m)

@@ -63,6 +63,19 @@ Public Class LoadAndSaveTests
     End Sub
 
     <Fact>
+    Public Sub WithoutAModifiedDateFieldSaveStillStoresTheValues()
+        HostData.Edit(Sub(data) data.Tables("UserDefinedField").Select("Description = 'ModifiedDate'")(0).Delete())
+        Dim run As New LoaderRun()
+        run.Run(Sub(form)
+                    EnterValue(form, 1, "12.25")
+                    form.BtnSave.PerformClick()
+                    Assert.False(form.BtnSave.Enabled)
+                End Sub)
+        Assert.Empty(run.Messages)
+        Assert.Equal(12.25D, CDec(HostData.StoredRow(HostData.Read(), 15)("DecValue")))
+    End Sub
+
+    <Fact>
     Public Sub SaveReportsAConcurrencyErrorWhenTheStoredRowChangedSinceLoading()
         Dim run As New LoaderRun()
         run.Run(Sub(form)

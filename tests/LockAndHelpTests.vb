@@ -54,6 +54,20 @@ Public Class LockAndHelpTests
     End Sub
 
     <Fact>
+    Public Sub UnlockedBeforeAnyRepositionLeavesTheFormRunning()
+        Dim run As New LoaderRun()
+        run.Run(Sub(form)
+                    Dim home As Point = form.Location
+                    Post(form, SharedModule.WIN32_MESSAGES.WM_UNLOCKED)
+                    Application.DoEvents()
+                    Assert.False(form.IsDisposed)
+                    Assert.Equal(home, form.Location)
+                End Sub)
+        ' Only the close asks, for the two values that are not stored yet.
+        Assert.Equal({"Save Changes: There are unsaved changes. Save Now?"}, run.Messages)
+    End Sub
+
+    <Fact>
     Public Sub F1ShowsTheFormsHelp()
         Dim run As New LoaderRun()
         run.Run(Sub(form)
