@@ -85,7 +85,7 @@ Public Class FrmDataLoader
     Private _versionNumber As Integer
 
     Dim _MinDBVersion As New Version("10.2.4414.0")
-    Private _hasNewUnsaveValue As Boolean
+    Private _hasNewUnsavedValue As Boolean
     Private _modifiedDateUDF As UserDefinedData
 
     Private Sub FrmDataLoader_Load(sender As Object, e As EventArgs) Handles Me.Load
@@ -134,7 +134,7 @@ Public Class FrmDataLoader
                         _modifiedDateUDF.DatValue = Date.Parse("1/1/1900")
                         _modifiedDateUDF.TargetId = _schoolID
                         ' The placeholder alone does not count as an unsaved change.
-                        _hasNewUnsaveValue = False
+                        _hasNewUnsavedValue = False
                     End If
                 Next
             Else
@@ -170,9 +170,9 @@ Public Class FrmDataLoader
             LblSchool.Text = schoolRecord.SchoolName
 
             DGView.Refresh()
-            AddHandler DGView.EditingControlShowing, AddressOf DGView1_EditingControlShowing
+            AddHandler DGView.EditingControlShowing, AddressOf DGView_EditingControlShowing
 
-            If _hasNewUnsaveValue = True Then
+            If _hasNewUnsavedValue = True Then
                 BtnSave.Enabled = True
             Else
                 BtnSave.Enabled = False
@@ -188,8 +188,8 @@ Public Class FrmDataLoader
 
     Private Sub FrmDataLoader_Shown(sender As Object, e As EventArgs) Handles Me.Shown
         If DGView.RowCount > 0 Then
-            ' Cells(1) is the value column, so the caret starts there.
-            DGView.CurrentCell = DGView.Rows(DGView.CurrentCell.RowIndex).Cells(1)
+            ' The caret starts in the value column.
+            DGView.CurrentCell = DGView.Rows(DGView.CurrentCell.RowIndex).Cells("ColDecValue")
         End If
         DGView.Focus()
     End Sub
@@ -243,7 +243,7 @@ Public Class FrmDataLoader
         End If
     End Sub
 
-    Private Sub txt_keypress(ByVal sender As Object, ByVal e As KeyPressEventArgs)
+    Private Sub Tbx_KeyPress(ByVal sender As Object, ByVal e As KeyPressEventArgs)
 
         Dim txt As TextBox = sender
 
@@ -326,7 +326,7 @@ Public Class FrmDataLoader
                         udd.TargetId = _schoolID
                         ' A missing value gets a new record with 0, and Save starts enabled so
                         ' these rows get stored.
-                        _hasNewUnsaveValue = True
+                        _hasNewUnsavedValue = True
                     End If
                     _UDDataList.Add(udd)
                 End If
@@ -408,24 +408,24 @@ Public Class FrmDataLoader
         End If
     End Sub
 
-    Private Sub DGView1_EditingControlShowing(sender As Object, e As DataGridViewEditingControlShowingEventArgs) Handles DGView.EditingControlShowing
-        ' Column 1 is ColDecValue. The grid reuses its editing TextBox, so the handlers are
-        ' attached once; attaching them again would run each one several times per key.
-        If Not _IsHandlerAdded AndAlso DGView.CurrentCell.ColumnIndex = 1 Then
+    Private Sub DGView_EditingControlShowing(sender As Object, e As DataGridViewEditingControlShowingEventArgs) Handles DGView.EditingControlShowing
+        ' The grid reuses its editing TextBox, so the handlers are attached once; attaching them
+        ' again would run each one several times per key.
+        If Not _IsHandlerAdded AndAlso DGView.CurrentCell.ColumnIndex = ColDecValue.Index Then
             Dim t As TextBox = e.Control
 
             If t IsNot Nothing Then
-                AddHandler t.KeyPress, New KeyPressEventHandler(AddressOf txt_keypress)
+                AddHandler t.KeyPress, New KeyPressEventHandler(AddressOf Tbx_KeyPress)
                 AddHandler t.KeyUp, AddressOf Tbx_KeyUp
                 _IsHandlerAdded = True
             End If
         End If
     End Sub
 
-    Private Shared Sub NotifyUserAndForceRedo(ByVal errorMessage As String, ByVal newValue As DataGridViewCellValidatingEventArgs)
+    Private Shared Sub NotifyUserAndForceRedo(ByVal errorMessage As String, ByVal e As DataGridViewCellValidatingEventArgs)
         MessageBox.Show(errorMessage, "Validation Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
         ' Cancel keeps the user in the cell until the value parses.
-        newValue.Cancel = True
+        e.Cancel = True
     End Sub
 
     Private lockScreen As LockScreenHelper.LockSplash = Nothing
@@ -441,7 +441,7 @@ Public Class FrmDataLoader
             End If
 
             maxSize = _formLoop.RepositionOpenForms
-            Invoke(New MethodInvoker(AddressOf LockExtra))
+            Invoke(New MethodInvoker(AddressOf ShowLockSplash))
 
         ElseIf m.Msg = SharedModule.WIN32_MESSAGES.WM_UNLOCKED Then
             If Not lockScreen Is Nothing Then
@@ -459,7 +459,7 @@ Public Class FrmDataLoader
 
     End Sub
 
-    Private Sub LockExtra()
+    Private Sub ShowLockSplash()
         ' Keeps a second reposition message from opening another splash.
         If Not isLocked Then
             isLocked = True
