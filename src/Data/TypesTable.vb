@@ -58,7 +58,7 @@ Namespace Data
 		''' </summary>
 		Public Shared Function LoadByGroupNameAndTypeDescription(ByVal groupName As String, ByVal typeDescription As String) As TypesTable
 
-			Dim TypesTable As New TypesTable
+			Dim entry As New TypesTable
 
 			Using dal As SqlDataAccessLayer = New SqlDataAccessLayer()
 				dal.CreateConnection(DatabaseHelper.GetConnectionString())
@@ -68,7 +68,7 @@ Namespace Data
 				dal.AddParameter("@TypeDescription", typeDescription)
 				Using dt As DataTable = dal.ExecuteDataTable()
 					If Not dt Is Nothing AndAlso dt.Rows.Count = 1 Then
-						With TypesTable
+						With entry
 							' Values go through the property setters, so each one raises its
 							' change notification, and a non-zero TypeId also reaches
 							' SetNewFlag(False).
@@ -84,7 +84,7 @@ Namespace Data
 				End Using
 			End Using
 
-			Return TypesTable
+			Return entry
 		End Function
 
 		''' <summary>
@@ -93,7 +93,7 @@ Namespace Data
 		''' </summary>
 		Public Shared Function LoadByTID(ByVal tid As Integer) As TypesTable
 
-			Dim TypesTable As New TypesTable
+			Dim entry As New TypesTable
 
 			Using dal As SqlDataAccessLayer = New SqlDataAccessLayer()
 				dal.CreateConnection(DatabaseHelper.GetConnectionString())
@@ -101,7 +101,7 @@ Namespace Data
 				dal.AddParameter("@TID", tid)
 				Using dt As DataTable = dal.ExecuteDataTable()
 					If Not dt Is Nothing AndAlso dt.Rows.Count = 1 Then
-						With TypesTable
+						With entry
 							.TypeId = CInt(dt.Rows(0)("TypeId"))
 							.GroupName = CStr(dt.Rows(0)("GroupName"))
 							.TypeDescription = CStr(dt.Rows(0)("TypeDescription"))
@@ -114,7 +114,7 @@ Namespace Data
 				End Using
 			End Using
 
-			Return TypesTable
+			Return entry
 
 		End Function
 
@@ -124,7 +124,7 @@ Namespace Data
 
 		Public Overrides Property PrimaryKey() As Integer
 			Get
-				PrimaryKey = CInt(TypeId)
+				Return TypeId
 			End Get
 			Set(ByVal value As Integer)
 				TypeId = value

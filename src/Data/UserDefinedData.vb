@@ -14,7 +14,7 @@ Namespace Data
 
 		Public Overrides Property PrimaryKey() As Integer
 			Get
-				PrimaryKey = CInt(UserDefinedDataId)
+				Return UserDefinedDataId
 			End Get
 			Set(ByVal value As Integer)
 				UserDefinedDataId = value

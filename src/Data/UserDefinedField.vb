@@ -180,7 +180,7 @@ Public NotInheritable Class UserDefinedField
 #Region " Internal implementations "
 
     Protected Overrides Sub InternalDelete(ByVal existingTransaction As System.Data.SqlClient.SqlTransaction)
-        Using dal As CorporateOrganizerOperationValueLoader.BusinessLayer.SqlDataAccessLayer = New CorporateOrganizerOperationValueLoader.BusinessLayer.SqlDataAccessLayer
+        Using dal As SqlDataAccessLayer = New SqlDataAccessLayer
             dal.CreateConnection(DatabaseHelper.GetConnectionString, existingTransaction)
             dal.BeginTransaction()
             dal.Query = "G_UserDefinedField_DeleteCascading"
@@ -196,7 +196,7 @@ Public NotInheritable Class UserDefinedField
     End Sub
 
     Protected Overrides Sub InternalInsert(ByVal existingTransaction As System.Data.SqlClient.SqlTransaction)
-        Using dal As CorporateOrganizerOperationValueLoader.BusinessLayer.SqlDataAccessLayer = New CorporateOrganizerOperationValueLoader.BusinessLayer.SqlDataAccessLayer
+        Using dal As SqlDataAccessLayer = New SqlDataAccessLayer
             dal.CreateConnection(DatabaseHelper.GetConnectionString, existingTransaction)
             dal.BeginTransaction()
             dal.Query = "G_UserDefinedField_Insert"
@@ -215,7 +215,7 @@ Public NotInheritable Class UserDefinedField
     End Sub
 
     Protected Overrides Sub InternalRead()
-        Using dal As CorporateOrganizerOperationValueLoader.BusinessLayer.SqlDataAccessLayer = New CorporateOrganizerOperationValueLoader.BusinessLayer.SqlDataAccessLayer
+        Using dal As SqlDataAccessLayer = New SqlDataAccessLayer
             dal.CreateConnection(DatabaseHelper.GetConnectionString)
             dal.Query = "G_UserDefinedField_Read"
             dal.AddParameter("@UserDefinedFieldID", UserDefinedFieldId)
@@ -240,7 +240,7 @@ Public NotInheritable Class UserDefinedField
         ' LoadedData must hold a UserDefinedField snapshot; the original values below come from
         ' it.
         Dim orig As UserDefinedField = CType(LoadedData, UserDefinedField)
-        Using dal As CorporateOrganizerOperationValueLoader.BusinessLayer.SqlDataAccessLayer = New CorporateOrganizerOperationValueLoader.BusinessLayer.SqlDataAccessLayer
+        Using dal As SqlDataAccessLayer = New SqlDataAccessLayer
             dal.CreateConnection(DatabaseHelper.GetConnectionString, existingTransaction)
             dal.BeginTransaction()
 

@@ -26,8 +26,7 @@ Public NotInheritable Class UserDefinedFieldsCollection
                             theObj.UserDefinedExTId = DirectCast(theTable.Rows(theCounter)("UserDefinedExTId"), Int32)
                             theObj.Description = DirectCast(theTable.Rows(theCounter)("Description"), System.String)
                             theObj.DataClass = DirectCast(theTable.Rows(theCounter)("DataClass"), System.String)
-                            Dim theSortOrder As Integer = DirectCast(theTable.Rows(theCounter)("SortOrder"), Int32)
-                            theObj.SortOrder = theSortOrder
+                            theObj.SortOrder = DirectCast(theTable.Rows(theCounter)("SortOrder"), Int32)
                             theObj.ToolTip = DirectCast(theTable.Rows(theCounter)("ToolTip"), System.String)
                             ' Inactive fields are loaded as well. Active is only copied and is not
                             ' used as a filter.
