@@ -284,7 +284,7 @@ Public NotInheritable Class SqlDataAccessLayer
         ' Only a Nothing value marks the parameter nullable, and a DBNull value does not.
         If value Is Nothing Then
             param.IsNullable = True
-        ElseIf value IsNot Nothing AndAlso TypeOf value Is String Then
+        ElseIf TypeOf value Is String Then
             If _dbCommand.CommandType = CommandType.Text Then
                 ValidateValueForSqlInjection(value.ToString())
             End If
@@ -772,8 +772,8 @@ Public NotInheritable Class SqlDataAccessLayer
             Dim doTrace As Boolean = (p.Direction <> ParameterDirection.ReturnValue AndAlso p.Direction <> ParameterDirection.Output)
             If Not input Then doTrace = (p.Direction <> ParameterDirection.Input)
 
-            If (input AndAlso doTrace) OrElse (Not input AndAlso doTrace) Then
-                SqlDataAccessLayer.TraceSource.TraceEvent(TraceEventType.Verbose, SqlDataAccessLayer._eventId, "SqlParameter: Name = {0}, Value = '{1}', Type = {2}, Size = {3}", p.ParameterName, p.Value, p.DbType, p.Size)
+            If doTrace Then
+                TraceSource.TraceEvent(TraceEventType.Verbose, _eventId, "SqlParameter: Name = {0}, Value = '{1}', Type = {2}, Size = {3}", p.ParameterName, p.Value, p.DbType, p.Size)
             End If
         Next
     End Sub
